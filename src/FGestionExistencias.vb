@@ -207,8 +207,12 @@ Public Class FGestionExistencias
                         Else
                             ' The last row is the one added on the first Agregar click. Leaving
                             ' here skips the reload.
+                            ' The grid under Mono does not follow the removal of its current row,
+                            ' so the record before it is made current first.
+                            Me.BindingContext(MisExistencias.Tables("TLosProductos")).Position -= 1
                             MisExistencias.Tables("TLosProductos").Rows(MisExistencias.Tables("TLosProductos").Rows.Count - 1).Delete()
                             TestigoNuevoIdentificador = Not TestigoNuevoIdentificador
+                            LecturaIterativaPermitida = True
 
                             Exit Sub
                         End If
