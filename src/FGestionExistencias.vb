@@ -244,9 +244,9 @@ Public Class FGestionExistencias
                     End If
 
             ' Modificar and Eliminar do nothing while a new row is pending, so they never act on a
-            ' row that only exists locally.
+            ' row that only exists locally, nor on an empty table, where no identifier is shown.
             Case "BModificar"       'mientras haya un nuevo identificador pendiente no se modifica
-                If TestigoNuevoIdentificador Then
+                If TestigoNuevoIdentificador Or TIdentificador.Text = String.Empty Then
                     Exit Sub
                 End If
                 ' The text is converted to Integer implicitly. It holds the bound identifier of
@@ -260,7 +260,7 @@ Public Class FGestionExistencias
                 End If
 
             Case "BEliminar"    'eliminación
-                If TestigoNuevoIdentificador Then
+                If TestigoNuevoIdentificador Or TIdentificador.Text = String.Empty Then
                     Exit Sub
                 End If
                 Identificador = TIdentificador.Text
@@ -327,8 +327,9 @@ Public Class FGestionExistencias
         Dim FraseSQL As String
         Dim MiComando As SqlCommand = Nothing
         ' Backslashes are doubled before storing, for example C:\img\a.jpg becomes C:\\img\\a.jpg.
-        ' TImagen_TextChanged undoes this before loading the file.
-        Dim NuevoCaminoImagen As String = TImagen.Text.Replace("\", "\\")
+        ' TImagen_TextChanged undoes this before loading the file. A path read back from the
+        ' database is already doubled, so it is made single first.
+        Dim NuevoCaminoImagen As String = TImagen.Text.Replace("\\", "\").Replace("\", "\\")
 
         FraseSQL = "UPDATE TLosProductos SET Producto = @Producto" _
                  & ", Tipo = @Tipo" _
@@ -441,9 +442,9 @@ Public Class FGestionExistencias
         FIresultado = PreExplorador.ShowDialog()
         If FIresultado = System.Windows.Forms.DialogResult.OK Then
             TImagen.Text = PreExplorador.FileName
-            ' The path is also written into the grid cell so that the bound row holds it. This
-            ' assumes the grid has a current row.
-            DGVExistencias.Item("Imagen", DGVExistencias.CurrentRow.Index).Value = TImagen.Text
+            ' The path is also written into the grid cell so that the bound row holds it. An
+            ' empty table leaves the grid with no current row.
+            If DGVExistencias.CurrentRow IsNot Nothing Then DGVExistencias.Item("Imagen", DGVExistencias.CurrentRow.Index).Value = TImagen.Text
         End If
         PreExplorador.Dispose()
 
@@ -452,17 +453,24 @@ Public Class FGestionExistencias
     ' Visualizacion de una imagen
     Private Sub TImagen_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TImagen.TextChanged
         Dim ModeloCamino As String
+        ' The image shown until now is released once it is replaced, so that its file is freed.
+        Dim ImagenAnterior As Image = PBImagen.Image
         If TImagen.Text <> String.Empty Then
             ' Stored paths hold doubled backslashes, so they are turned back into single ones
             ' before opening the file.
             ModeloCamino = TImagen.Text.Replace("\\", "\")
-            ' Image.FromFile throws if the path does not exist or is not an image. Bound text
-            ' changes fire this event on every row change.
-            PBImagen.Image = Image.FromFile(ModeloCamino)
+            ' Bound text changes and typing fire this event on every row change and keystroke,
+            ' so a path that is missing, partial or not an image shows no image.
+            Try
+                PBImagen.Image = Image.FromFile(ModeloCamino)
+            Catch
+                PBImagen.Image = Nothing
+            End Try
             PBImagen.SizeMode = PictureBoxSizeMode.StretchImage
         Else
             PBImagen.Image = Nothing
         End If
+        If ImagenAnterior IsNot Nothing Then ImagenAnterior.Dispose()
     End Sub
 
 

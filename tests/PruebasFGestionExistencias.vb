@@ -15,6 +15,8 @@ Public Class PruebasFGestionExistencias
     ' Las respuestas que se dan, por orden, a los mensajes del formulario, y los textos de estos.
     ReadOnly Respuestas As New Queue(Of DialogResult)
     ReadOnly Mensajes As New List(Of String)
+    ' El camino que se escribe en el diálogo de Cargar imagen.
+    Dim ImagenElegida As String
     WithEvents Contestador As New System.Windows.Forms.Timer With {.Interval = 50, .Enabled = True}
 
     Sub New()
@@ -44,6 +46,11 @@ Public Class PruebasFGestionExistencias
         Base("DELETE FROM TLosProductos")
         Abrir()
         Assert.Empty(Buscar("TProducto").DataBindings)
+        Pulsar("BModificar", DialogResult.Yes)
+        Pulsar("BEliminar", DialogResult.Yes)
+        ImagenElegida = "/no/existe.png"
+        Pulsar("BCargarImagen")
+        Assert.Equal(ImagenElegida, Buscar("TImagen").Text)
         Pulsar("BAgregar")
         Assert.Equal("1", Buscar("TIdentificador").Text)
         Pulsar("BAgregar", DialogResult.Yes)
@@ -98,6 +105,7 @@ Public Class PruebasFGestionExistencias
 
     <Fact>
     Sub ModificarGuardaLasCajasEnElRegistroActual()
+        Base("UPDATE TLosProductos SET Imagen = @0 WHERE Identificador = @1", "C:\\img\\tuerca.jpg", 2)
         Abrir()
         Pulsar("BSiguiente")
         Buscar("TProducto").Text = "Tuerca M8"
@@ -106,6 +114,7 @@ Public Class PruebasFGestionExistencias
         Dim Fila = Base("SELECT * FROM TLosProductos WHERE Identificador = @0", 2).Rows(0)
         Assert.Equal("Tuerca M8", Fila("Producto"))
         Assert.Equal(30, Fila("Cantidad"))
+        Assert.Equal("C:\\img\\tuerca.jpg", Fila("Imagen"))
     End Sub
 
     <Fact>
@@ -119,6 +128,7 @@ Public Class PruebasFGestionExistencias
 
     <Fact>
     Sub LaImagenSeMuestraYSeGuardaConElRegistro()
+        Base("UPDATE TLosProductos SET Imagen = @0 WHERE Identificador = @1", "/no/existe.png", 3)
         Dim Archivo = IO.Path.Combine(IO.Path.GetTempPath(), "producto.png")
         Using Imagen As New Bitmap(8, 8)
             Imagen.Save(Archivo, Imaging.ImageFormat.Png)
@@ -126,7 +136,10 @@ Public Class PruebasFGestionExistencias
         Abrir()
         Dim Marco = CType(Buscar("PBImagen"), PictureBox)
         Assert.Null(Marco.Image)
-        Buscar("TImagen").Text = Archivo
+        Buscar("TImagen").Text = Archivo.Substring(0, 5)
+        Assert.Null(Marco.Image)
+        ImagenElegida = Archivo
+        Pulsar("BCargarImagen")
         Assert.NotNull(Marco.Image)
         Pulsar("BModificar", DialogResult.Yes)
         Assert.Equal(Archivo, Base("SELECT Imagen FROM TLosProductos WHERE Identificador = @0", 1).Rows(0)(0))
@@ -134,6 +147,8 @@ Public Class PruebasFGestionExistencias
         Assert.Null(Marco.Image)
         Pulsar("BAnterior")
         Assert.NotNull(Marco.Image)
+        Pulsar("BUltimo")
+        Assert.Null(Marco.Image)
     End Sub
 
     <Fact>
@@ -204,9 +219,15 @@ Public Class PruebasFGestionExistencias
         CType(Buscar(Nombre), Button).PerformClick()
     End Sub
 
-    ' Contesta el mensaje abierto con la siguiente respuesta, o con OK.
+    ' Contesta el mensaje abierto con la siguiente respuesta, o con OK, y el diálogo de archivo
+    ' con ImagenElegida.
     Private Sub Contestador_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Contestador.Tick
         For Each Ventana As Form In Application.OpenForms
+            If Ventana.GetType().Name = "DialogForm" Then
+                Ventana.Controls.OfType(Of ComboBox)().First(Function(Caja) Caja.DropDownStyle = ComboBoxStyle.DropDown).Text = ImagenElegida
+                CType(Ventana.AcceptButton, Button).PerformClick()
+                Exit For
+            End If
             Dim Texto = Ventana.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             If Texto IsNot Nothing AndAlso Ventana.DialogResult = DialogResult.None Then
                 Mensajes.Add(Texto.GetValue(Ventana))
