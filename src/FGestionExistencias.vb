@@ -9,7 +9,7 @@ Public Class FGestionExistencias
 
     '----------------- zona de declaraciones ------------------
 
-    Dim CR As Char = Char.ConvertFromUtf32(13)
+    Dim CR As Char = ControlChars.Cr
     ''' <summary>
     ''' True only between a successful AbrirDB and CerrarDB. FormClosing uses it to decide whether
     ''' to close the database.
@@ -119,7 +119,7 @@ Public Class FGestionExistencias
     Private Function CrearComando(ByRef UnaConexion As SqlConnection, _
                                       ByVal FraseSql As String) As SqlCommand
 
-        Dim UnComando As New SqlCommand
+        Dim UnComando As SqlCommand
         '     procesamiento 
         UnComando = UnaConexion.CreateCommand
         UnComando.CommandType = CommandType.Text
@@ -142,17 +142,17 @@ Public Class FGestionExistencias
         ' The next identifier is the highest existing one plus 1, for example 3, 7 and 5 give 8.
         ' An empty table gives 1. Rows marked Deleted are skipped because reading their fields
         ' throws.
-        Dim SiguiIdentificador As Integer = 0
+        Dim MayorIdentificador As Integer = 0
         If MisExistencias.Tables("TLosProductos").Rows.Count > 0 Then
             For Each UnRegistro As DataRow In MisExistencias.Tables("TLosProductos").Rows()
                 If UnRegistro.RowState <> DataRowState.Deleted Then
-                    If UnRegistro("Identificador") > SiguiIdentificador Then
-                        SiguiIdentificador = UnRegistro("Identificador")
+                    If UnRegistro("Identificador") > MayorIdentificador Then
+                        MayorIdentificador = UnRegistro("Identificador")
                     End If
                 End If
             Next
         End If
-        Return SiguiIdentificador + 1
+        Return MayorIdentificador + 1
     End Function
 
 
@@ -452,17 +452,17 @@ Public Class FGestionExistencias
 
     ' Visualizacion de una imagen
     Private Sub TImagen_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TImagen.TextChanged
-        Dim ModeloCamino As String
+        Dim CaminoImagen As String
         ' The image shown until now is released once it is replaced, so that its file is freed.
         Dim ImagenAnterior As Image = PBImagen.Image
         If TImagen.Text <> String.Empty Then
             ' Stored paths hold doubled backslashes, so they are turned back into single ones
             ' before opening the file.
-            ModeloCamino = TImagen.Text.Replace("\\", "\")
+            CaminoImagen = TImagen.Text.Replace("\\", "\")
             ' Bound text changes and typing fire this event on every row change and keystroke,
             ' so a path that is missing, partial or not an image shows no image.
             Try
-                PBImagen.Image = Image.FromFile(ModeloCamino)
+                PBImagen.Image = Image.FromFile(CaminoImagen)
             Catch
                 PBImagen.Image = Nothing
             End Try
